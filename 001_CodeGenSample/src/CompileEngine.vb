@@ -73,7 +73,8 @@ Public Class CompileEngine
         realsourcecode = PrepareRealSourceCode()
         myAssembly = createassembly(realsourcecode)
 
-        CallEntry(myAssembly, EntryPoint)
+        ' A failed compile gives no assembly, and so nothing to run.
+        If Not myAssembly Is Nothing Then CallEntry(myAssembly, EntryPoint)
         Return m_errors
     End Function
 
