@@ -1,0 +1,80 @@
+<TestFixture>
+Public Class SnippetDialogTests
+    <Test>
+    Public Sub AMessageShowsWithTheCaptionAndItsSuffix()
+        Dim captions As New List(Of String), texts As New List(Of String)
+        Dim answer As Func(Of Boolean) =
+            Function()
+                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith("Exec Inline"))
+                If box Is Nothing Then Return False
+                captions.Add(box.Text)
+                texts.Add(MessageText(box))
+                box.Close()
+                Return True
+            End Function
+        Assert.AreEqual(2, Drive(Sub()
+                                     Controller.ShowMessage("it went wrong", "Build")
+                                     Controller.ShowMessage("plain")
+                                 End Sub, answer, answer))
+        Assert.AreEqual({"Exec Inline  -- Build", "Exec Inline "}, captions)
+        Assert.AreEqual({"it went wrong", "plain"}, texts)
+    End Sub
+
+    <Test>
+    Public Sub TheDialogShowsTheCodeTheErrorsAndTheException()
+        Dim engine As New CompileEngine("Undeclared()", CompileEngine.languagetype.vb, "Main")
+        Dim errors() As Object = engine.Run()
+        Dim exceptionText As String = Nothing, code As String = Nothing, listed As String() = Nothing
+        Assert.AreEqual(2, Drive(Sub() Controller.ShowMessage(engine.sourceCode, errors, New InvalidOperationException("boom"), 0),
+            Function()
+                Dim box As Form = Shown("Exception!")
+                If box Is Nothing Then Return False
+                exceptionText = MessageText(box)
+                box.Close()
+                Return True
+            End Function,
+            Function()
+                Dim dialog As Form = Shown("Errors")
+                If dialog Is Nothing OrElse Not dialog.Visible Then Return False
+                code = Control(Of TextBox)(dialog, "txtCode").Text
+                listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
+                dialog.Close()
+                Return True
+            End Function))
+        StringAssert.StartsWith("System.InvalidOperationException: boom", exceptionText)
+        Assert.AreEqual(engine.sourceCode, code)
+        Assert.AreEqual({"12(0): BC30451 'Undeclared' is not declared. It may be inaccessible due to its protection level."}, listed)
+    End Sub
+
+    <Test>
+    Public Sub RunCompilesTheEditedCodeAgainAndABlankBoxRunsNothing()
+        AppDomain.CurrentDomain.SetData("ran", Nothing)
+        Dim dialog As Form = Nothing
+        Dim blankStayed As Boolean
+        Dim steps As Func(Of Boolean)() = {
+            Function()
+                dialog = Shown("Errors")
+                If dialog Is Nothing OrElse Not dialog.Visible Then Return False
+                Control(Of TextBox)(dialog, "txtCode").Text = "AppDomain.CurrentDomain.SetData(""ran"", 1);"
+                Control(Of Button)(dialog, "cmdRun").PerformClick()
+                Return True
+            End Function,
+            Function()
+                If Control(Of ListBox)(dialog, "lstErrors").Items.Count > 0 Then Return False
+                Control(Of TextBox)(dialog, "txtCode").Text = "  "
+                Control(Of Button)(dialog, "cmdRun").PerformClick()
+                Threading.Thread.Sleep(1000)
+                Return True
+            End Function,
+            Function()
+                blankStayed = Control(Of TextBox)(dialog, "txtCode").Text = "  "
+                Control(Of Button)(dialog, "cmdClose").PerformClick()
+                Return True
+            End Function}
+        Dim wrong As New CompileEngine("Undeclared();", CompileEngine.languagetype.csharp, "Main")
+        Dim errors() As Object = wrong.Run()
+        Assert.AreEqual(3, Drive(Sub() Controller.ShowMessage(wrong.sourceCode, errors, Nothing, 1), steps))
+        Assert.AreEqual(1, AppDomain.CurrentDomain.GetData("ran"))
+        Assert.IsTrue(blankStayed)
+    End Sub
+End Class
