@@ -5,11 +5,11 @@ Public Class SnippetDialogTests
         Dim captions As New List(Of String), texts As New List(Of String)
         Dim answer As Func(Of Boolean) =
             Function()
-                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith("Exec Inline"))
+                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith("Exec Inline") AndAlso open.Visible)
                 If box Is Nothing Then Return False
                 captions.Add(box.Text)
                 texts.Add(MessageText(box))
-                box.Close()
+                OnItsThread(box, AddressOf box.Close)
                 Return True
             End Function
         Assert.AreEqual(2, Drive(Sub()
@@ -30,15 +30,15 @@ Public Class SnippetDialogTests
                 Dim box As Form = Shown("Exception!")
                 If box Is Nothing Then Return False
                 exceptionText = MessageText(box)
-                box.Close()
+                OnItsThread(box, AddressOf box.Close)
                 Return True
             End Function,
             Function()
                 Dim dialog As Form = Shown("Errors")
-                If dialog Is Nothing OrElse Not dialog.Visible Then Return False
+                If dialog Is Nothing Then Return False
                 code = Control(Of TextBox)(dialog, "txtCode").Text
                 listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
-                dialog.Close()
+                OnItsThread(dialog, AddressOf dialog.Close)
                 Return True
             End Function))
         StringAssert.StartsWith("System.InvalidOperationException: boom", exceptionText)
@@ -50,31 +50,34 @@ Public Class SnippetDialogTests
     Public Sub RunCompilesTheEditedCodeAgainAndABlankBoxRunsNothing()
         AppDomain.CurrentDomain.SetData("ran", Nothing)
         Dim dialog As Form = Nothing
-        Dim blankStayed As Boolean
+        Dim wrapped, blank As String
         Dim steps As Func(Of Boolean)() = {
             Function()
                 dialog = Shown("Errors")
-                If dialog Is Nothing OrElse Not dialog.Visible Then Return False
-                Control(Of TextBox)(dialog, "txtCode").Text = "AppDomain.CurrentDomain.SetData(""ran"", 1);"
-                Control(Of Button)(dialog, "cmdRun").PerformClick()
+                If dialog Is Nothing Then Return False
+                OnItsThread(dialog, Sub()
+                                        Control(Of TextBox)(dialog, "txtCode").Text = "AppDomain.CurrentDomain.SetData(""ran"", 1);"
+                                        Control(Of Button)(dialog, "cmdRun").PerformClick()
+                                    End Sub)
                 Return True
             End Function,
             Function()
                 If Control(Of ListBox)(dialog, "lstErrors").Items.Count > 0 Then Return False
-                Control(Of TextBox)(dialog, "txtCode").Text = "  "
-                Control(Of Button)(dialog, "cmdRun").PerformClick()
+                wrapped = Control(Of TextBox)(dialog, "txtCode").Text
+                OnItsThread(dialog, Sub()
+                                        Control(Of TextBox)(dialog, "txtCode").Text = "  "
+                                        Control(Of Button)(dialog, "cmdRun").PerformClick()
+                                    End Sub)
                 Threading.Thread.Sleep(1000)
-                Return True
-            End Function,
-            Function()
-                blankStayed = Control(Of TextBox)(dialog, "txtCode").Text = "  "
-                Control(Of Button)(dialog, "cmdClose").PerformClick()
+                blank = Control(Of TextBox)(dialog, "txtCode").Text
+                OnItsThread(dialog, AddressOf Control(Of Button)(dialog, "cmdClose").PerformClick)
                 Return True
             End Function}
         Dim wrong As New CompileEngine("Undeclared();", CompileEngine.languagetype.csharp, "Main")
         Dim errors() As Object = wrong.Run()
-        Assert.AreEqual(3, Drive(Sub() Controller.ShowMessage(wrong.sourceCode, errors, Nothing, 1), steps))
+        Assert.AreEqual(2, Drive(Sub() Controller.ShowMessage(wrong.sourceCode, errors, Nothing, 1), steps))
         Assert.AreEqual(1, AppDomain.CurrentDomain.GetData("ran"))
-        Assert.IsTrue(blankStayed)
+        StringAssert.Contains("public class Fred {", wrapped)
+        Assert.AreEqual("  ", blank)
     End Sub
 End Class

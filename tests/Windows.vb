@@ -1,35 +1,42 @@
 ''' <summary>
-''' Answers the windows that a blocking call opens: a WinForms timer on the test's thread ticks inside
-''' their modal loops and tries the steps in turn, each until it returns True. Steps only record and
-''' close; the test asserts afterwards. Whatever is still open after a minute is closed.
+''' Answers the windows that a call opens, on whatever thread they run: while the call goes on, another
+''' thread tries the steps in turn every tenth of a second, each until it returns True, and the call
+''' is then waited for. Steps only record and close; the test asserts afterwards. Whatever is still
+''' open after a minute is closed, so that no test hangs.
 ''' </summary>
 Public Module Windows
-    Public Function Drive(ByVal blockingCall As Action, ByVal ParamArray steps() As Func(Of Boolean)) As Integer
+    Public Function Drive(ByVal theCall As Action, ByVal ParamArray steps() As Func(Of Boolean)) As Integer
         Dim done As Integer = 0
-        Dim started As DateTime = DateTime.Now
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick,
+        Dim answering As New Threading.Thread(
             Sub()
-                If done < steps.Length AndAlso steps(done)() Then done += 1
-                If DateTime.Now - started > TimeSpan.FromMinutes(1) Then
+                Dim giveUp As DateTime = DateTime.Now.AddMinutes(1)
+                While done < steps.Length AndAlso DateTime.Now < giveUp
+                    Threading.Thread.Sleep(100)
+                    Try
+                        If steps(done)() Then done += 1
+                    Catch notYet As Exception
+                    End Try
+                End While
+                If done < steps.Length Then
                     For Each open As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                        open.Close()
+                        OnItsThread(open, AddressOf open.Close)
                     Next
                 End If
-            End Sub
-        timer.Start()
-        Try
-            blockingCall()
-        Finally
-            timer.Stop()
-        End Try
+            End Sub)
+        answering.Start()
+        theCall()
+        answering.Join()
         Return done
     End Function
 
-    ''' <summary>The open window with this caption, or Nothing.</summary>
+    ''' <summary>The open, visible window with this caption, or Nothing.</summary>
     Public Function Shown(ByVal caption As String) As Form
-        Return Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text = caption)
+        Return Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text = caption AndAlso open.Visible)
     End Function
+
+    Public Sub OnItsThread(ByVal window As Form, ByVal action As MethodInvoker)
+        window.Invoke(action)
+    End Sub
 
     ''' <summary>The text of one of Mono's message boxes, which draws it itself.</summary>
     Public Function MessageText(ByVal box As Form) As String
