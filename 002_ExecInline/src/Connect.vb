@@ -19,7 +19,7 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
        Private _addInInstance As AddIn
        Private m_indentSize As Integer = 4
        Private m_Code As String
-       Private m_language As CodeGenSample.CompileEngine.languagetype = CodeGenSample.CompileEngine.languagetype.Basic
+       Private m_language As CodeGenSample.CompileEngine.languagetype = CodeGenSample.CompileEngine.languagetype.vb
 
 
        Public Sub OnBeginShutdown(ByRef custom As System.Array) Implements IDTExtensibility2.OnBeginShutdown
@@ -79,7 +79,7 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
                        ' Every language other than "Basic" is compiled as C#, whatever the
                        ' document actually holds.
                        If _applicationObject.ActiveDocument.Language = "Basic" Then
-                           m_language = CodeGenSample.CompileEngine.languagetype.Basic
+                           m_language = CodeGenSample.CompileEngine.languagetype.vb
                        Else
                            m_language = CodeGenSample.CompileEngine.languagetype.CSharp
                        End If

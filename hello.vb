@@ -1,0 +1,2 @@
+Console.WriteLine("Hello from the selected code")
+Console.WriteLine("6 * 7 = " & (6 * 7))
