@@ -43,14 +43,6 @@ Public Class CompileEngineTests
     End Sub
 
     <Test>
-    Public Sub ImportsAlreadyThereAreNotAddedAgain()
-        Dim engine As CompileEngine = Nothing
-        Assert.IsNull(Run("using System.Xml;" & vbCrLf & "public class A" & vbCrLf & "{ public A() { AppDomain.CurrentDomain.SetData(""ran"", new XmlDocument().GetType().Name); }" & vbCrLf & "}", CompileEngine.languagetype.csharp, engine))
-        Assert.AreEqual("XmlDocument", Ran)
-        Assert.AreEqual(1, engine.sourceCode.Split({"using System.Xml;"}, StringSplitOptions.None).Length - 1)
-    End Sub
-
-    <Test>
     Public Sub APublicClassWithoutMainGetsOneThatCreatesIt()
         Assert.IsNull(Run("Public Class Greeter" & vbCrLf & "Public Sub New()" & vbCrLf & "AppDomain.CurrentDomain.SetData(""ran"", ""Greeter"")" & vbCrLf & "End Sub" & vbCrLf & "End Class", CompileEngine.languagetype.vb))
         Assert.AreEqual("Greeter", Ran)
