@@ -71,9 +71,11 @@ Public Class ConnectTests
             Function()
                 Dim dialog As Form = Shown("Errors")
                 If dialog Is Nothing Then Return False
-                listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
-                code = Control(Of TextBox)(dialog, "txtCode").Text
-                OnItsThread(dialog, AddressOf dialog.Close)
+                OnItsThread(dialog, Sub()
+                                        listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
+                                        code = Control(Of TextBox)(dialog, "txtCode").Text
+                                        dialog.Close()
+                                    End Sub)
                 Return True
             End Function
         Assert.AreEqual(1, Drive(Sub() Click(New OpenDocument("Basic", "Undeclared()")), closeDialog))

@@ -36,9 +36,11 @@ Public Class SnippetDialogTests
             Function()
                 Dim dialog As Form = Shown("Errors")
                 If dialog Is Nothing Then Return False
-                code = Control(Of TextBox)(dialog, "txtCode").Text
-                listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
-                OnItsThread(dialog, AddressOf dialog.Close)
+                OnItsThread(dialog, Sub()
+                                        code = Control(Of TextBox)(dialog, "txtCode").Text
+                                        listed = Control(Of ListBox)(dialog, "lstErrors").Items.Cast(Of String).ToArray()
+                                        dialog.Close()
+                                    End Sub)
                 Return True
             End Function))
         StringAssert.StartsWith("System.InvalidOperationException: boom", exceptionText)
@@ -50,7 +52,7 @@ Public Class SnippetDialogTests
     Public Sub RunCompilesTheEditedCodeAgainAndABlankBoxRunsNothing()
         AppDomain.CurrentDomain.SetData("ran", Nothing)
         Dim dialog As Form = Nothing
-        Dim wrapped, blank As String
+        Dim wrapped, blank As String, listed As Integer
         Dim steps As Func(Of Boolean)() = {
             Function()
                 dialog = Shown("Errors")
@@ -62,8 +64,10 @@ Public Class SnippetDialogTests
                 Return True
             End Function,
             Function()
-                If Control(Of ListBox)(dialog, "lstErrors").Items.Count > 0 Then Return False
+                ' The refresh lists the errors before it shows the wrapped code.
                 wrapped = Control(Of TextBox)(dialog, "txtCode").Text
+                If Not wrapped.Contains("public class Fred {") Then Return False
+                listed = Control(Of ListBox)(dialog, "lstErrors").Items.Count
                 OnItsThread(dialog, Sub()
                                         Control(Of TextBox)(dialog, "txtCode").Text = "  "
                                         Control(Of Button)(dialog, "cmdRun").PerformClick()
@@ -77,7 +81,7 @@ Public Class SnippetDialogTests
         Dim errors() As Object = wrong.Run()
         Assert.AreEqual(2, Drive(Sub() Controller.ShowMessage(wrong.sourceCode, errors, Nothing, 1), steps))
         Assert.AreEqual(1, AppDomain.CurrentDomain.GetData("ran"))
-        StringAssert.Contains("public class Fred {", wrapped)
+        Assert.AreEqual(0, listed)
         Assert.AreEqual("  ", blank)
     End Sub
 End Class

@@ -19,7 +19,10 @@ Public Module Windows
                 End While
                 If done < steps.Length Then
                     For Each open As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                        OnItsThread(open, AddressOf open.Close)
+                        Try
+                            OnItsThread(open, AddressOf open.Close)
+                        Catch gone As Exception
+                        End Try
                     Next
                 End If
             End Sub)
@@ -34,6 +37,7 @@ Public Module Windows
         Return Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text = caption AndAlso open.Visible)
     End Function
 
+    ''' <summary>Runs on the window's thread, once it has loaded.</summary>
     Public Sub OnItsThread(ByVal window As Form, ByVal action As MethodInvoker)
         window.Invoke(action)
     End Sub
