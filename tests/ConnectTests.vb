@@ -66,7 +66,7 @@ Public Class ConnectTests
 
     <Test>
     Public Sub ACompileErrorOrAThrowOpensTheSnippetDialog()
-        Dim listed As String() = Nothing, code As String = Nothing, exceptionText As String = Nothing
+        Dim listed As String() = Nothing, code As String = Nothing, seen As New List(Of String)
         Dim closeDialog As Func(Of Boolean) =
             Function()
                 Dim dialog As Form = Shown("Errors")
@@ -84,14 +84,8 @@ Public Class ConnectTests
         StringAssert.Contains("Public Class Fred", code)
 
         Assert.AreEqual(2, Drive(Sub() Click(New OpenDocument("CSharp", "throw new InvalidOperationException(""boom"");")),
-            Function()
-                Dim box As Form = Shown("Exception!")
-                If box Is Nothing Then Return False
-                exceptionText = MessageText(box)
-                OnItsThread(box, AddressOf box.Close)
-                Return True
-            End Function, closeDialog))
-        StringAssert.StartsWith("System.InvalidOperationException: boom", exceptionText)
+            CloseMessage("Exception!", seen), closeDialog))
+        StringAssert.StartsWith("System.InvalidOperationException: boom", seen(1))
         Assert.IsEmpty(listed)
         StringAssert.Contains("public class Fred {", code)
     End Sub
@@ -121,19 +115,11 @@ Public Class ConnectTests
 
     <Test>
     Public Sub AFailureReadingTheDocumentIsReported()
-        Dim caption As String = Nothing, text As String = Nothing
+        Dim seen As New List(Of String)
         Dim handled As Boolean
-        Assert.AreEqual(1, Drive(Sub() Click(New BrokenDocument(), handled),
-            Function()
-                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith("Exec Inline") AndAlso open.Visible)
-                If box Is Nothing Then Return False
-                caption = box.Text
-                text = MessageText(box)
-                OnItsThread(box, AddressOf box.Close)
-                Return True
-            End Function))
-        Assert.AreEqual("Exec Inline  -- Big Trouble in Little China", caption)
-        StringAssert.StartsWith("Sorry, Immediate Execution failed badly" & vbCrLf & "Input:" & vbCrLf & "Console.WriteLine(1)" & vbCrLf & "Error:" & vbCrLf & "System.IO.IOException: the document went away", text)
+        Assert.AreEqual(1, Drive(Sub() Click(New BrokenDocument(), handled), CloseMessage("Exec Inline", seen)))
+        Assert.AreEqual("Exec Inline  -- Big Trouble in Little China", seen(0))
+        StringAssert.StartsWith("Sorry, Immediate Execution failed badly" & vbCrLf & "Input:" & vbCrLf & "Console.WriteLine(1)" & vbCrLf & "Error:" & vbCrLf & "System.IO.IOException: the document went away", seen(1))
         Assert.IsTrue(handled)
     End Sub
 End Class

@@ -2,37 +2,21 @@
 Public Class SnippetDialogTests
     <Test>
     Public Sub AMessageShowsWithTheCaptionAndItsSuffix()
-        Dim captions As New List(Of String), texts As New List(Of String)
-        Dim answer As Func(Of Boolean) =
-            Function()
-                Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith("Exec Inline") AndAlso open.Visible)
-                If box Is Nothing Then Return False
-                captions.Add(box.Text)
-                texts.Add(MessageText(box))
-                OnItsThread(box, AddressOf box.Close)
-                Return True
-            End Function
+        Dim seen As New List(Of String)
         Assert.AreEqual(2, Drive(Sub()
                                      Controller.ShowMessage("it went wrong", "Build")
                                      Controller.ShowMessage("plain")
-                                 End Sub, answer, answer))
-        Assert.AreEqual({"Exec Inline  -- Build", "Exec Inline "}, captions)
-        Assert.AreEqual({"it went wrong", "plain"}, texts)
+                                 End Sub, CloseMessage("Exec Inline", seen), CloseMessage("Exec Inline", seen)))
+        Assert.AreEqual({"Exec Inline  -- Build", "it went wrong", "Exec Inline ", "plain"}, seen)
     End Sub
 
     <Test>
     Public Sub TheDialogShowsTheCodeTheErrorsAndTheException()
         Dim engine As New CompileEngine("Undeclared()", CompileEngine.languagetype.vb, "Main")
         Dim errors() As Object = engine.Run()
-        Dim exceptionText As String = Nothing, code As String = Nothing, listed As String() = Nothing
+        Dim seen As New List(Of String), code As String = Nothing, listed As String() = Nothing
         Assert.AreEqual(2, Drive(Sub() Controller.ShowMessage(engine.sourceCode, errors, New InvalidOperationException("boom"), 0),
-            Function()
-                Dim box As Form = Shown("Exception!")
-                If box Is Nothing Then Return False
-                exceptionText = MessageText(box)
-                OnItsThread(box, AddressOf box.Close)
-                Return True
-            End Function,
+            CloseMessage("Exception!", seen),
             Function()
                 Dim dialog As Form = Shown("Errors")
                 If dialog Is Nothing Then Return False
@@ -43,7 +27,7 @@ Public Class SnippetDialogTests
                                     End Sub)
                 Return True
             End Function))
-        StringAssert.StartsWith("System.InvalidOperationException: boom", exceptionText)
+        StringAssert.StartsWith("System.InvalidOperationException: boom", seen(1))
         Assert.AreEqual(engine.sourceCode, code)
         Assert.AreEqual({"12(0): BC30451 'Undeclared' is not declared. It may be inaccessible due to its protection level."}, listed)
     End Sub

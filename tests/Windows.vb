@@ -42,6 +42,21 @@ Public Module Windows
         window.Invoke(action)
     End Sub
 
+    ''' <summary>
+    ''' A step that closes the message box whose caption starts so, once it shows, and adds its caption
+    ''' and text to the list.
+    ''' </summary>
+    Public Function CloseMessage(ByVal captionStart As String, ByVal seen As List(Of String)) As Func(Of Boolean)
+        Return Function()
+                   Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith(captionStart) AndAlso open.Visible)
+                   If box Is Nothing Then Return False
+                   seen.Add(box.Text)
+                   seen.Add(MessageText(box))
+                   OnItsThread(box, AddressOf box.Close)
+                   Return True
+               End Function
+    End Function
+
     ''' <summary>The text of one of Mono's message boxes, which draws it itself.</summary>
     Public Function MessageText(ByVal box As Form) As String
         Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
