@@ -76,7 +76,7 @@ Public Class Ide
         End Get
     End Property
 
-    Public ReadOnly Property Name As String = "Microsoft Visual Studio" Implements DTE.Name
+    Public ReadOnly Property Name As String Implements DTE.Name
     Public ReadOnly Property FileName As String Implements DTE.FileName
     Public ReadOnly Property Version As String Implements DTE.Version
     Public ReadOnly Property Windows As Windows Implements DTE.Windows

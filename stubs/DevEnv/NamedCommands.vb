@@ -79,7 +79,7 @@ Public Class NamedCommand
 
     Public ReadOnly Property Name As String Implements Command.Name
     Public ReadOnly Property Collection As Commands Implements Command.Collection
-    Public ReadOnly Property IsAvailable As Boolean = True Implements Command.IsAvailable
+    Public ReadOnly Property IsAvailable As Boolean Implements Command.IsAvailable
     Public ReadOnly Property Guid As String Implements Command.Guid
     Public ReadOnly Property ID As Integer Implements Command.ID
     Public Property Bindings As Object Implements Command.Bindings

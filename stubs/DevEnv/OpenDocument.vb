@@ -10,21 +10,14 @@ Public Class OpenDocument
 
     ''' <summary>Opens a .vb file as Basic, any other as CSharp.</summary>
     Public Shared Function Open(ByVal path As String) As OpenDocument
-        Return New OpenDocument(If(IO.Path.GetExtension(path).ToLowerInvariant() = ".vb", "Basic", "CSharp"), IO.File.ReadAllText(path)) With {.m_FullName = IO.Path.GetFullPath(path)}
+        Return New OpenDocument(If(IO.Path.GetExtension(path).ToLowerInvariant() = ".vb", "Basic", "CSharp"), IO.File.ReadAllText(path))
     End Function
-
-    Private m_FullName As String
-
-    Public ReadOnly Property FullName As String Implements Document.FullName
-        Get
-            Return m_FullName
-        End Get
-    End Property
 
     Public Property Language As String Implements Document.Language
     Public ReadOnly Property Selection As Object Implements Document.Selection
     Public Overridable ReadOnly Property IndentSize As Integer = 4 Implements Document.IndentSize
-    Public ReadOnly Property TabSize As Integer = 4 Implements Document.TabSize
+    Public ReadOnly Property TabSize As Integer Implements Document.TabSize
+    Public ReadOnly Property FullName As String Implements Document.FullName
     Public ReadOnly Property DTE As DTE Implements Document.DTE
     Public ReadOnly Property Kind As String Implements Document.Kind
     Public ReadOnly Property Collection As Documents Implements Document.Collection
@@ -32,12 +25,12 @@ Public Class OpenDocument
     Public ReadOnly Property Name As String Implements Document.Name
     Public ReadOnly Property Path As String Implements Document.Path
     Public Property [ReadOnly] As Boolean Implements Document.ReadOnly
-    Public Property Saved As Boolean = True Implements Document.Saved
+    Public Property Saved As Boolean Implements Document.Saved
     Public ReadOnly Property Windows As Windows Implements Document.Windows
     Public ReadOnly Property ProjectItem As ProjectItem Implements Document.ProjectItem
     Public ReadOnly Property ExtenderNames As Object Implements Document.ExtenderNames
     Public ReadOnly Property ExtenderCATID As String Implements Document.ExtenderCATID
-    Public ReadOnly Property Type As String = "Text" Implements Document.Type
+    Public ReadOnly Property Type As String Implements Document.Type
 
     Public ReadOnly Property Extender(ByVal ExtenderName As String) As Object Implements Document.Extender
         Get
