@@ -4,18 +4,14 @@
 Public Class Ide
     Implements DTE
 
-    Private ReadOnly m_Document As Document
-    Private ReadOnly m_LocaleID As Integer
-    Private ReadOnly m_CommandBars As New CommandBars
-    Private ReadOnly m_Commands As New NamedCommands(Me)
-
     Public Sub New(ByVal document As Document, Optional ByVal localeID As Integer = 1033, Optional ByVal editCaption As String = "Edit")
-        m_Document = document
-        m_LocaleID = localeID
+        ActiveDocument = document
+        Me.LocaleID = localeID
+        Commands = New NamedCommands(Me)
         EditMenu = New CommandBarPopup With {.Caption = editCaption}
         Dim menuBar As New CommandBar With {.Name = "MenuBar"}
         menuBar.Controls.Add(EditMenu)
-        m_CommandBars.Add(menuBar)
+        CommandBars = New CommandBars From {menuBar}
     End Sub
 
     Public ReadOnly Property EditMenu As CommandBarPopup
@@ -41,28 +37,9 @@ Public Class Ide
     End Function
 
     Public ReadOnly Property CommandBars As Object Implements DTE.CommandBars
-        Get
-            Return m_CommandBars
-        End Get
-    End Property
-
     Public ReadOnly Property Commands As Commands Implements DTE.Commands
-        Get
-            Return m_Commands
-        End Get
-    End Property
-
     Public ReadOnly Property LocaleID As Integer Implements DTE.LocaleID
-        Get
-            Return m_LocaleID
-        End Get
-    End Property
-
     Public ReadOnly Property ActiveDocument As Document Implements DTE.ActiveDocument
-        Get
-            Return m_Document
-        End Get
-    End Property
 
     Public ReadOnly Property DTE As DTE Implements DTE.DTE
         Get
