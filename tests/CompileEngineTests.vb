@@ -49,6 +49,13 @@ Public Class CompileEngineTests
         ClearMarks()
         Assert.IsNull(Run("public class Greeter" & vbCrLf & "{ public Greeter() { AppDomain.CurrentDomain.SetData(""ran"", ""cs Greeter""); }" & vbCrLf & "}", CompileEngine.languagetype.csharp))
         Assert.AreEqual("cs Greeter", Ran)
+        ' A name that does not end its line, an Imports of a namespace within System, and a namespace around the class.
+        ClearMarks()
+        Assert.IsNull(Run("Imports System.Text" & vbCrLf & "Public Class Greeter : Inherits Object" & vbCrLf & "Public Sub New()" & vbCrLf & "AppDomain.CurrentDomain.SetData(""ran"", New StringBuilder(""Inherits"").ToString())" & vbCrLf & "End Sub" & vbCrLf & "End Class", CompileEngine.languagetype.vb))
+        Assert.AreEqual("Inherits", Ran)
+        ClearMarks()
+        Assert.IsNull(Run("namespace Greeting {" & vbCrLf & "public class Greeter : Object {" & vbCrLf & "public Greeter() { AppDomain.CurrentDomain.SetData(""ran"", ""namespace""); }" & vbCrLf & "}" & vbCrLf & "}", CompileEngine.languagetype.csharp))
+        Assert.AreEqual("namespace", Ran)
     End Sub
 
     <Test>

@@ -161,9 +161,10 @@ Public Class CompileEngine
                 ' posName becomes 12. The test below (posName > 12) tells these two cases
                 ' apart.
                 Dim posName As Integer = strRealSourceCode.IndexOf("Public Class") + "Public Class ".Length
-                ' The class name is taken as the rest of that line up to CrLf. Math.Min keeps
-                ' the search start within the string.
-                Dim posFin As Integer = strRealSourceCode.IndexOf(ControlChars.CrLf, _
+                ' The class name ends at the first blank, colon or line end after it, so an
+                ' Inherits on the same line is left out. Math.Min keeps the search start within
+                ' the string.
+                Dim posFin As Integer = strRealSourceCode.IndexOfAny((" :" & ControlChars.Tab & ControlChars.CrLf).ToCharArray(), _
                                 Math.Min(strRealSourceCode.Length, posName))
                 If posName > "Public Class ".Length - 1 Then
                     Dim strFormClass As String = strRealSourceCode.Substring(posName, posFin - posName)
@@ -198,13 +199,15 @@ Public Class CompileEngine
                 ' "public class " is 13 characters, so a missing declaration gives posName 12,
                 ' as in the VB branch.
                 Dim posName As Integer = strRealSourceCode.IndexOf("public class") + "public class ".Length
-                Dim posFin As Integer = strRealSourceCode.IndexOf(ControlChars.CrLf, _
+                ' The class name ends at the first blank, colon, brace or line end after it.
+                Dim posFin As Integer = strRealSourceCode.IndexOfAny((" :{" & ControlChars.Tab & ControlChars.CrLf).ToCharArray(), _
                                 Math.Min(strRealSourceCode.Length, posName))
                 Dim posBad As Integer
                 If posName > "public class ".Length - 1 Then
                     Dim strFormClass As String = strRealSourceCode.Substring(posName, posFin - posName)
-                    ' Main is inserted before the last "}" in the text.
-                    posBad = strRealSourceCode.LastIndexOf("}")
+                    ' Main is inserted just after the class's opening "{", so it stays inside
+                    ' the class when a namespace encloses it.
+                    posBad = strRealSourceCode.IndexOf("{", posName) + 1
                     If posBad > 0 Then
                         strRealSourceCode = _
                             strRealSourceCode.Substring(0, posBad) & _
@@ -253,8 +256,9 @@ Public Class CompileEngine
 
         Dim strImportStatements As String = ""
         For Each strStatement As String In [Imports]
-            ' A statement is added only when its exact text is not already in the source.
-            If strRealSourceCode.IndexOf(strStatement) < 0 Then
+            ' A statement is added only when its exact text is not already in the source, other
+            ' than as the start of a longer name: "Imports System.Text" does not hold "Imports System".
+            If Not Regex.IsMatch(strRealSourceCode, Regex.Escape(strStatement) & "(?!\.)") Then
                 strImportStatements += strStatement & ControlChars.CrLf
             End If
         Next
