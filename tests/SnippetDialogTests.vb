@@ -36,12 +36,13 @@ Public Class SnippetDialogTests
     Public Sub RunCompilesTheEditedCodeAgainAndABlankBoxRunsNothing()
         AppDomain.CurrentDomain.SetData("ran", Nothing)
         Dim dialog As Form = Nothing
-        Dim wrapped, blank As String, listed As Integer
+        Dim wrapped, blank As String, listed As Integer, offItsThread As Boolean
         Dim steps As Func(Of Boolean)() = {
             Function()
                 dialog = Shown("Errors")
                 If dialog Is Nothing Then Return False
                 OnItsThread(dialog, Sub()
+                                        AddHandler Control(Of TextBox)(dialog, "txtCode").TextChanged, Sub(box, e) offItsThread = offItsThread Or dialog.InvokeRequired
                                         Control(Of TextBox)(dialog, "txtCode").Text = "AppDomain.CurrentDomain.SetData(""ran"", 1);"
                                         Control(Of Button)(dialog, "cmdRun").PerformClick()
                                     End Sub)
@@ -66,6 +67,7 @@ Public Class SnippetDialogTests
         Assert.AreEqual(2, Drive(Sub() Controller.ShowMessage(wrong.sourceCode, errors, Nothing, 1), steps))
         Assert.AreEqual(1, AppDomain.CurrentDomain.GetData("ran"))
         Assert.AreEqual(0, listed)
+        Assert.IsFalse(offItsThread, "the refresh changed the code box off the dialog's thread")
         Assert.AreEqual("  ", blank)
     End Sub
 End Class

@@ -55,31 +55,36 @@ Public Class frmImmediateSnippet
 
     Private Sub cmdRun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRun.Click
         ' Compiling and running happen off the calling thread, so the window stays responsive.
+        ' The code is read here, on the window's thread.
         Dim t As New System.Threading.Thread(AddressOf RunTheProg)
-        t.Start()
+        t.Start(txtCode.Text)
     End Sub
 
-    Private Sub RunTheProg()
-        Dim sourceCode As String = txtCode.Text.Trim()
+    Private Sub RunTheProg(ByVal code As Object)
+        Dim sourceCode As String = CStr(code).Trim()
         ' A snippet that is empty or only whitespace is ignored.
         If sourceCode = "" Then Exit Sub
         Dim CE As CodeGenSample.CompileEngine
         Dim entryPoint As String
         If entryPoint = "" Then entryPoint = "Main"
-        CE = New CodeGenSample.CompileEngine(sourceCode, m_language, entryPoint)
-        m_Errors = CE.Run()
-        m_SourceCode = ce.sourceCode
-        If Not ce.Exception Is Nothing Then
-            m_Exception = ce.Exception
-            ' Only one level of inner exception is unwrapped.
-            If Not m_Exception.InnerException Is Nothing Then
-                m_Exception = m_Exception.InnerException
+        ' One run at a time, so that a second press of Run does not mix its results with the first's.
+        SyncLock Me
+            CE = New CodeGenSample.CompileEngine(sourceCode, m_language, entryPoint)
+            m_Errors = CE.Run()
+            m_SourceCode = ce.sourceCode
+            If Not ce.Exception Is Nothing Then
+                m_Exception = ce.Exception
+                ' Only one level of inner exception is unwrapped.
+                If Not m_Exception.InnerException Is Nothing Then
+                    m_Exception = m_Exception.InnerException
+                End If
+            Else
+                ' Clearing here keeps the previous run's exception from showing again.
+                m_Exception = Nothing
             End If
-        Else
-            ' Clearing here keeps the previous run's exception from showing again.
-            m_Exception = Nothing
-        End If
-        UpDateForm()
+            ' The window is refreshed on its own thread.
+            Invoke(New MethodInvoker(AddressOf UpDateForm))
+        End SyncLock
 
     End Sub
 
