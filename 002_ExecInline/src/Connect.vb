@@ -88,7 +88,7 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
 
                        Go(_applicationObject.ActiveDocument.Selection.Text)
                    Catch ex As Exception
-                       Controller.ShowMessage("Sorry, Immediate Execution failed badly" & vbCrLf & "Input:" & vbCrLf & _applicationObject.ActiveDocument.Selection.Text & vbCrLf & "Error:" & vbCrLf & ex.ToString(), "Big Trouble in Little China")
+                       Controller.ShowMessage("Sorry, Immediate Execution failed badly" & vbCrLf & "Input:" & vbCrLf & _applicationObject.ActiveDocument?.Selection.Text & vbCrLf & "Error:" & vbCrLf & ex.ToString(), "Big Trouble in Little China")
                    End Try
 
                    ' Handled is set even when the run failed, because the failure was already
@@ -113,17 +113,16 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
 
        Private Sub Go(ByVal code As String)
            m_Code = code
+           Dim language As CodeGenSample.CompileEngine.languagetype = m_language
 
            ' The code compiles and runs on a new thread, so Exec returns at once and the IDE
-           ' stays responsive while the selected code executes.
-           Dim _Thread As New Threading.Thread(AddressOf RunTheProg)
+           ' stays responsive while the selected code executes. The thread gets this command's
+           ' code and language, which a next command may change in the fields meanwhile.
+           Dim _Thread As New Threading.Thread(Sub() RunTheProg(code, language))
            _Thread.Start()
        End Sub
 
-       Private Sub RunTheProg()
-           Dim code As String
-           code = m_Code
-
+       Private Sub RunTheProg(ByVal code As String, ByVal language As CodeGenSample.CompileEngine.languagetype)
            ' An empty selection ends the run here, so nothing is compiled and no message is
            ' shown.
            If code = "" Then Return
@@ -133,14 +132,14 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
                className = "Main"
            End If
 
-           Dim oneCompiler As New CompileEngine(code, m_language, className)
+           Dim oneCompiler As New CompileEngine(code, language, className)
 
            Dim RetValry() As Object = oneCompiler.Run
 
            ' A message appears only when the run returned values or raised an exception; a run
            ' with neither shows nothing.
            If RetValry IsNot Nothing Or oneCompiler.Exception IsNot Nothing Then
-               Controller.ShowMessage(oneCompiler.sourceCode, RetValry, oneCompiler.Exception, CInt(m_language))
+               Controller.ShowMessage(oneCompiler.sourceCode, RetValry, oneCompiler.Exception, CInt(language))
            End If
        End Sub
    End Class
