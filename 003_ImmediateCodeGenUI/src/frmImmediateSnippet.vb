@@ -82,8 +82,8 @@ Public Class frmImmediateSnippet
                 ' Clearing here keeps the previous run's exception from showing again.
                 m_Exception = Nothing
             End If
-            ' The window is refreshed on its own thread.
-            Invoke(New MethodInvoker(AddressOf UpDateForm))
+            ' The window is refreshed on its own thread, if it is still open.
+            If IsHandleCreated Then Invoke(New MethodInvoker(AddressOf UpDateForm))
         End SyncLock
 
     End Sub
