@@ -32,12 +32,15 @@ Public Module Windows
         Return done
     End Function
 
-    ''' <summary>The open, visible window with this caption, or Nothing.</summary>
+    ''' <summary>The open, visible window with this caption, once Invoke reaches its thread, or Nothing.</summary>
     Public Function Shown(ByVal caption As String) As Form
-        Return Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text = caption AndAlso open.Visible)
+        Return Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text = caption AndAlso open.Visible AndAlso open.InvokeRequired)
     End Function
 
-    ''' <summary>Runs on the window's thread, once it has loaded.</summary>
+    ''' <summary>
+    ''' Runs on the window's thread, once it has loaded. Until a window has its handle, Mono runs it on
+    ''' the calling thread instead: Shown and CloseMessage find a window only once InvokeRequired.
+    ''' </summary>
     Public Sub OnItsThread(ByVal window As Form, ByVal action As MethodInvoker)
         window.Invoke(action)
     End Sub
@@ -48,7 +51,7 @@ Public Module Windows
     ''' </summary>
     Public Function CloseMessage(ByVal captionStart As String, ByVal seen As List(Of String)) As Func(Of Boolean)
         Return Function()
-                   Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith(captionStart) AndAlso open.Visible)
+                   Dim box As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(open) open.Text.StartsWith(captionStart) AndAlso open.Visible AndAlso open.InvokeRequired)
                    If box Is Nothing Then Return False
                    seen.Add(box.Text)
                    seen.Add(MessageText(box))
