@@ -18,7 +18,6 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
        Private _applicationObject As DTE
        Private _addInInstance As AddIn
        Private m_indentSize As Integer = 4
-       Private m_Code As String
        Private m_language As CodeGenSample.CompileEngine.languagetype = CodeGenSample.CompileEngine.languagetype.vb
 
 
@@ -81,7 +80,7 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
                        If _applicationObject.ActiveDocument.Language = "Basic" Then
                            m_language = CodeGenSample.CompileEngine.languagetype.vb
                        Else
-                           m_language = CodeGenSample.CompileEngine.languagetype.CSharp
+                           m_language = CodeGenSample.CompileEngine.languagetype.csharp
                        End If
 
                        m_indentSize = _applicationObject.ActiveDocument.IndentSize
@@ -112,12 +111,11 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
        End Sub
 
        Private Sub Go(ByVal code As String)
-           m_Code = code
            Dim language As CodeGenSample.CompileEngine.languagetype = m_language
 
            ' The code compiles and runs on a new thread, so Exec returns at once and the IDE
-           ' stays responsive while the selected code executes. The thread gets this command's
-           ' code and language, which a next command may change in the fields meanwhile.
+           ' stays responsive while the selected code executes. The thread is handed this command's
+           ' code and language, as the next command may change m_language meanwhile.
            Dim _Thread As New Threading.Thread(Sub() RunTheProg(code, language))
            _Thread.Start()
        End Sub
@@ -127,19 +125,19 @@ Public Class Connect : Implements IDTExtensibility2 : Implements IDTCommandTarge
            ' shown.
            If code = "" Then Return
 
-           Dim className As String
-           If className = "" Then
-               className = "Main"
+           Dim entryPoint As String
+           If entryPoint = "" Then
+               entryPoint = "Main"
            End If
 
-           Dim oneCompiler As New CompileEngine(code, language, className)
+           Dim oneCompiler As New CompileEngine(code, language, entryPoint)
 
-           Dim RetValry() As Object = oneCompiler.Run
+           Dim compilerErrors() As Object = oneCompiler.Run
 
-           ' A message appears only when the run returned values or raised an exception; a run
-           ' with neither shows nothing.
-           If RetValry IsNot Nothing Or oneCompiler.Exception IsNot Nothing Then
-               Controller.ShowMessage(oneCompiler.sourceCode, RetValry, oneCompiler.Exception, CInt(language))
+           ' A message appears only when the compile gave errors or the run raised an exception; a
+           ' run with neither shows nothing.
+           If compilerErrors IsNot Nothing Or oneCompiler.Exception IsNot Nothing Then
+               Controller.ShowMessage(oneCompiler.sourceCode, compilerErrors, oneCompiler.Exception, language)
            End If
        End Sub
    End Class
