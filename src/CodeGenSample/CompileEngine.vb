@@ -170,13 +170,13 @@ Public Class CompileEngine
                     Dim strFormClass As String = strRealSourceCode.Substring(posName, posFin - posName)
                     ' Main goes just before the last "End Class" in the text. It creates an
                     ' instance of the first public class found.
-                    Dim posBad As Integer = strRealSourceCode.LastIndexOf("End Class")
-                    If posBad > 0 Then
-                        strRealSourceCode = strRealSourceCode.Substring(0, posBad) & _
+                    Dim posInsert As Integer = strRealSourceCode.LastIndexOf("End Class")
+                    If posInsert > 0 Then
+                        strRealSourceCode = strRealSourceCode.Substring(0, posInsert) & _
                             "Private Shared Sub Main()" & ControlChars.CrLf & _
                             "Dim frm As New " & strFormClass & _
                             "()" & ControlChars.CrLf & "End Sub" & ControlChars.CrLf & _
-                            strRealSourceCode.Substring(posBad)
+                            strRealSourceCode.Substring(posInsert)
                     End If
                 Else
                     ' With no public class, the snippet is treated as plain statements. They
@@ -202,21 +202,21 @@ Public Class CompileEngine
                 ' The class name ends at the first blank, colon, brace or line end after it.
                 Dim posFin As Integer = strRealSourceCode.IndexOfAny((" :{" & ControlChars.Tab & ControlChars.CrLf).ToCharArray(), _
                                 Math.Min(strRealSourceCode.Length, posName))
-                Dim posBad As Integer
+                Dim posInsert As Integer
                 If posName > "public class ".Length - 1 Then
                     Dim strFormClass As String = strRealSourceCode.Substring(posName, posFin - posName)
                     ' Main is inserted just after the class's opening "{", so it stays inside
                     ' the class when a namespace encloses it.
-                    posBad = strRealSourceCode.IndexOf("{", posName) + 1
-                    If posBad > 0 Then
+                    posInsert = strRealSourceCode.IndexOf("{", posName) + 1
+                    If posInsert > 0 Then
                         strRealSourceCode = _
-                            strRealSourceCode.Substring(0, posBad) & _
+                            strRealSourceCode.Substring(0, posInsert) & _
                             "static void Main() {" & ControlChars.CrLf & _
                             strFormClass & _
                             " fred = new " & strFormClass & _
                             "();" & ControlChars.CrLf & _
                             "}" & ControlChars.CrLf & _
-                            strRealSourceCode.Substring(posBad)
+                            strRealSourceCode.Substring(posInsert)
                     End If
                 Else
                     strRealSourceCode = _
@@ -262,7 +262,7 @@ Public Class CompileEngine
                 strImportStatements += strStatement & ControlChars.CrLf
             End If
         Next
-        Return strImportStatements.ToString
+        Return strImportStatements
     End Function
 
     Public Sub CallEntry(ByVal asmbly As [Assembly], ByVal entrypoint As String)
